@@ -225,7 +225,7 @@ Public Class frmTiff
             MsgBox(ex.ToString, MsgBoxStyle.Exclamation, "Error....")
         End Try
     End Sub
-    Private Sub frmTiff_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs)
+    Private Sub frmTiff_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles MyBase.FormClosing
         Try
             StopPlayer = True
             SAVE_SETTINGS()
@@ -264,12 +264,12 @@ Public Class frmTiff
                 reader.Close()
                 reader = Nothing
                 stream = Nothing
+                ' Applied only when the file was read, so a first start keeps the designer's size.
+                Me.Top = stTif_settings.top
+                Me.Left = stTif_settings.left
+                Me.Width = stTif_settings.width
+                Me.Height = stTif_settings.height
             End If
-            ' Applied even when no file exists, in which case all values are zero.
-            Me.Top = stTif_settings.top
-            Me.Left = stTif_settings.left
-            Me.Width = stTif_settings.width
-            Me.Height = stTif_settings.height
         Catch ex As Exception
             MsgBox(ex.ToString, MsgBoxStyle.Exclamation, "Error....")
         End Try
