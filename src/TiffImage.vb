@@ -29,20 +29,20 @@ Public Class TiffImage
 
     Public ReadOnly Property PageCount() As Integer
         Get
-            ' The file is opened again on every read.
-            Dim tiffImage As Image = Image.FromFile(FileName)
-            Dim objGuid As Guid = tiffImage.FrameDimensionsList(0)
-            Dim objDimension As New FrameDimension(objGuid)
-            Dim total As Integer = tiffImage.GetFrameCount(objDimension)
-            PageCount = total
+            ' The file is opened again on every read, and released before the count returns.
+            Using tiffImage As Image = Image.FromFile(FileName)
+                Dim objGuid As Guid = tiffImage.FrameDimensionsList(0)
+                Dim objDimension As New FrameDimension(objGuid)
+                Dim total As Integer = tiffImage.GetFrameCount(objDimension)
+                PageCount = total
+            End Using
         End Get
     End Property
 
 
     Public Function GetSpecificPage(ByVal pageNumber As Integer) As Image
 
-        Dim tiffImage As Image = Image.FromFile(FileName)
-        Using ms As New MemoryStream()
+        Using tiffImage As Image = Image.FromFile(FileName), ms As New MemoryStream()
 
             Dim objGuid As Guid = tiffImage.FrameDimensionsList(0)
             Dim objDimension As New FrameDimension(objGuid)
@@ -51,8 +51,11 @@ Public Class TiffImage
             ' Saving writes only the active frame, so the returned picture holds just this one
             ' page.
             tiffImage.Save(ms, Imaging.ImageFormat.Bmp)
-            Dim newImage As Image = Image.FromStream(ms)
-            GetSpecificPage = newImage
+            ' An image read from a stream needs that stream for its whole life, so the caller gets
+            ' a copy that holds its own pixels.
+            Using newImage As Image = Image.FromStream(ms)
+                GetSpecificPage = New Bitmap(newImage)
+            End Using
         End Using
 
 

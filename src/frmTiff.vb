@@ -103,7 +103,7 @@ Public Class frmTiff
             ' the menu is reset straight away.
             For x = 0 To tiff.PageCount - 1
                 'show each page using the delay from the settings....
-                Me.Invoke(New dlSET_IMAGE(AddressOf SET_IMAGE), New System.Drawing.Bitmap(tiff.GetSpecificPage(x)), x)
+                Me.Invoke(New dlSET_IMAGE(AddressOf SET_IMAGE), tiff.GetSpecificPage(x), x)
                 ' Stop is checked only after the sleep, so it can take up to one full delay to
                 ' act. While paused, it is checked every 200 ms.
                 Thread.Sleep(tiff.delay)
@@ -170,7 +170,7 @@ Public Class frmTiff
             If PlayOK = True Then
                 'Load image....
                 Me.Text = "Tiff Player (File: " & tiff.FileName & " frame 1)"
-                pctTiff.BackgroundImage = New Bitmap(tiff.GetSpecificPage(0))
+                pctTiff.BackgroundImage = tiff.GetSpecificPage(0)
                 tiff.delay = stTif_settings.delay
             Else
                 Me.Text = "Tiff Player"
@@ -324,9 +324,9 @@ Public Class frmTiff
 
             st = InputBox("Please enter a size multiplier between 1 and 20 i.e. 2 = 2x image size", "Fit Window to image", stTif_settings.size)
             siz = Val(st)
-            ' "0", "abc" or anything above 20 falls back to 1. For example, a 200 px wide image at
-            ' 2 gives a 400 px window.
-            If siz = 0 Then siz = 1
+            ' "0", a negative number, "abc" or anything above 20 falls back to 1. For example, a
+            ' 200 px wide image at 2 gives a 400 px window.
+            If siz <= 0 Then siz = 1
             If siz > 20 Then siz = 1
             ' Width and Height cover the whole window, borders and menu included, so the image
             ' area ends up smaller than image size times siz.
